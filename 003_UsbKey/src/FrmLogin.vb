@@ -129,7 +129,7 @@ Public Class FrmLogin
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
@@ -140,7 +140,7 @@ Public Class FrmLogin
         If mExit Then
             pg1.Visible = False
             Timer1.Enabled = False
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
         Else
             If mWaitTicks > 150 Then
                 Timer1.Enabled = False

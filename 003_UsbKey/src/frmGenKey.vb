@@ -50,7 +50,7 @@ Public Class FrmGenKey
                 RaiseEvent ehThreadStatus("清除USBKEY失败！！", True)
             Else
 
-                mReturnUsbKey = mString.mTrim(AuthKey.Text)
+                mReturnUsbKey = ""
                 mIsrealValidate = True
                 RaiseEvent ehThreadStatus("清除USBKEY成功！！", True)
                 AuthKey.Text = ""
@@ -231,7 +231,7 @@ Public Class FrmGenKey
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Me.Dispose()
+        Me.Close()
 
     End Sub
 
