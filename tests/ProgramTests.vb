@@ -1,4 +1,9 @@
-Imports System.Windows.Forms
+Imports System.IO
+Imports System.Reflection
+Imports System.Security.Cryptography
+Imports System.Text
+Imports Crm_Ixlavel.DataAccess
+Imports Infragistics.Win.UltraWinEditors
 Imports UsbKey
 
 ''' <summary>
@@ -10,6 +15,44 @@ Public Class ProgramTests
     Public Sub New(ByVal server As CrmServerFixture)
     End Sub
 
+    Friend Shared Function Run(ByVal target As Object, ByVal name As String) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, Nothing)
+    End Function
+
+    ''' <summary>
+    ''' 登陆 as FrmLogin's worker does it; gives the status it reports (the user id, or -1).
+    ''' </summary>
+    Private Shared Function Login(ByVal org As String, ByVal user As String, ByVal password As String, Optional ByRef form As FrmLogin = Nothing) As Integer
+        Dim status As Integer
+        form = New FrmLogin
+        form.tsorgname.Text = org
+        form.tsUserName.Text = user
+        form.tsPassWord.Text = password
+        AddHandler form.ehThreadStatus, Sub(s) status = s
+        Run(form, "mGetServer")
+        Return status
+    End Function
+
+    Private Shared Function ServerKey(ByVal id As String) As String
+        Return CommonModule.ws.query("select usbkey from crm_yh where id=" & id).Tables("result").Rows(0)(0).ToString()
+    End Function
+
+    Private Shared Function GenKey(ByVal userId As String, ByVal code As String) As FrmGenKey
+        Dim key As New FrmGenKey With {.mCurUserID = userId}
+        key.AuthKey.Text = code
+        key.AxNDePs1 = New ePsNDMODLib.NDePsClass
+        key.AxNDHash1 = New ePsNDMODLib.NDHashClass
+        Run(key, "mGenKey")
+        Return key
+    End Function
+
+    Private Shared Function ClearKey(ByVal userId As String) As FrmGenKey
+        Dim key As New FrmGenKey With {.mCurUserID = userId, .mscKey = False}
+        AddHandler key.ehThreadStatus, AddressOf key.Status
+        Run(key, "mGetServer")
+        Return key
+    End Function
+
     <Fact>
     Public Sub StartShowsMenuWithManagementDisabled()
         Using main As New mainForm
@@ -18,6 +61,147 @@ Public Class ProgramTests
             Assert.Equal("管理UsbKey", main.usbkeymenu.Text)
             Assert.False(main.usbkeymenu.Enabled)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AdministratorLoginOpensManagement()
+        Dim form As FrmLogin = Nothing
+        Assert.Equal(1, Login("demo", "admin", "admin", form))
+        Assert.True(form.misValidate)
+        Assert.Equal("系统管理员", CommonModule.UserType)
+        Using main As New mainForm
+            main.mEnabled()
+            Assert.True(main.usbkeymenu.Enabled)
+            Assert.IsType(Of UsbKeyMain)(Assert.Single(main.MdiChildren))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OtherUserTypeLogsInWithManagementDisabled()
+        Assert.Equal(3, Login("demo", "lisi", "ls123"))
+        Using main As New mainForm
+            main.mEnabled()
+            Assert.False(main.usbkeymenu.Enabled)
+            Assert.Empty(main.MdiChildren)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordOrCancelLeavesLoggedOut()
+        Dim form As FrmLogin = Nothing
+        Assert.Equal(-1, Login("demo", "admin", "wrong", form))
+        Assert.False(form.misValidate)
+        form.Show()
+        form.Button2.PerformClick()
+        Assert.False(form.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub LoginHistoryKeepsOneRowPerUserAndFillsTheDialog()
+        Dim ms As New mExeSQL
+        ms.mAccessSqlini(CommonModule.AccessData)
+        ms.mSqlStr = "delete from mysystable"
+        ms.mSqlExe("")
+        CommonModule.orgName = "o1"
+        CommonModule.UserName = "u1"
+        Dim form As New FrmLogin
+        form.GetType().GetMethod("mUpdateUser", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {"p"})
+        ms.mSqlStr = "select lastlogin from mysystable"
+        Dim first As String = ""
+        ms.mSqlExe("", first)
+        Threading.Thread.Sleep(1100)
+        form.GetType().GetMethod("mUpdateUser", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {"p"})
+        Dim second As String = ""
+        ms.mSqlExe("", second)
+        Dim count As String = ""
+        ms.mSqlStr = "select count(*) from mysystable"
+        ms.mSqlExe("", count)
+        ms.mSqlClose()
+        Assert.Equal("1", count)
+        Assert.NotEqual(first, second)
+        form.Show()
+        Assert.Equal("o1", form.tsorgname.Text)
+        Assert.Equal("u1", form.tsUserName.Text)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SearchListsMatchingAccountsWithCaptions()
+        Login("demo", "admin", "admin")
+        Using form As New UsbKeyMain
+            form.Show()
+            CType(form.g1.Controls("fd0"), UltraComboEditor).SelectedIndex = 1
+            CType(form.g1.Controls("op0"), UltraComboEditor).SelectedIndex = 4
+            form.g1.Controls.OfType(Of Windows.Forms.TextBox)().Single().Text = "is"
+            form.Button1.PerformClick()
+            Dim rows As DataTable = CType(form.TGrid.DataSource, DataSet).Tables("result")
+            Assert.Equal("lisi", Assert.Single(rows.Rows)("crm_yhname"))
+            Assert.False(form.TGrid.Columns(0).Visible)
+            Assert.Equal({"用户名", "用户全名", "用户简档", "用户角色", "Usbkey"}, form.TGrid.Columns.Cast(Of Windows.Forms.DataGridViewColumn)().Skip(1).Select(Function(c) c.HeaderText))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WhereClauseNeedsBothFieldAndOperator()
+        Using form As New UsbKeyMain
+            form.Show()
+            Dim fd As UltraComboEditor = CType(form.g1.Controls("fd0"), UltraComboEditor)
+            Dim op As UltraComboEditor = CType(form.g1.Controls("op0"), UltraComboEditor)
+            form.g1.Controls.OfType(Of Windows.Forms.TextBox)().Single().Text = "张三, 李四"
+            fd.SelectedIndex = 2
+            Assert.Equal(" where 1=1  ", Run(form, "mGetWhereStr"))
+            op.SelectedIndex = 1
+            Assert.Equal(" where 1=1   and  ( crm_qm='张三' or crm_qm='李四' ) ", Run(form, "mGetWhereStr"))
+            fd.SelectedIndex = 0
+            Assert.Equal(" where 1=1  ", Run(form, "mGetWhereStr"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GenerateKeyWritesTokenAndRegistersCode()
+        Login("demo", "admin", "admin")
+        Dim key As FrmGenKey = GenKey("2", "abc")
+        Assert.Equal("初始化USBKEY成功！！", key.lbmessage.Text)
+        Assert.True(key.mIsrealValidate)
+        Assert.Equal("abc", key.mReturnUsbKey)
+        Assert.Equal("abc", ServerKey("2"))
+        Dim token As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "token")
+        Assert.Equal(New HMACMD5(New Byte() {}).ComputeHash(Encoding.UTF8.GetBytes("abc")), File.ReadAllBytes(Path.Combine(token, "18")))
+        Assert.Equal(MD5.Create().ComputeHash(Enumerable.Repeat(CByte(&H36), 64).ToArray()), File.ReadAllBytes(Path.Combine(token, "35")))
+    End Sub
+
+    <Fact>
+    Public Sub ClearKeyEmptiesItForServerAndGrid()
+        Login("demo", "admin", "admin")
+        GenKey("3", "xyz")
+        Dim key As FrmGenKey = ClearKey("3")
+        Assert.Equal("清除USBKEY成功！！", key.lbmessage.Text)
+        Assert.True(key.mIsrealValidate)
+        Assert.Equal("", key.mReturnUsbKey)
+        Assert.Equal("", ServerKey("3"))
+    End Sub
+
+    <Fact>
+    Public Sub UnknownAccountFailsToGenerateOrClear()
+        Login("demo", "admin", "admin")
+        Dim key As FrmGenKey = GenKey("99", "abc")
+        Assert.Equal("初始化USBKEY失败！！", key.lbmessage.Text)
+        Assert.False(key.mIsrealValidate)
+        key = ClearKey("99")
+        Assert.Equal("清除USBKEY失败！！", key.lbmessage.Text)
+        Assert.False(key.mIsrealValidate)
+    End Sub
+
+    <Fact>
+    Public Sub CloseKeyDialogChangesNothing()
+        Login("demo", "admin", "admin")
+        Dim key As New FrmGenKey With {.mCurUserID = "1", .mReturnUsbKey = "k"}
+        key.Show()
+        Assert.Equal("k", key.AuthKey.Text)
+        key.Button2.PerformClick()
+        Assert.False(key.Visible)
+        Assert.False(key.mIsrealValidate)
+        Assert.Equal("", ServerKey("1"))
     End Sub
 
 End Class

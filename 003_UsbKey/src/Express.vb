@@ -193,6 +193,8 @@ Public Class Express
 		If c = "," Then Return 3
 
 		If c = """" Then Return 4
+
+		If Char.IsWhiteSpace(c) Then Return 5  'between words
 		Return 0
 	End Function
 
