@@ -119,7 +119,7 @@ Public Class mString2
             End If
         End While
 
-        Return RetureString
+        Return RetureString & InputString
     End Function
     Public Shared Function mGetMidStr(ByVal InputString As String, ByVal StartString As String, ByVal EndString As String, Optional ByVal isFilter As Boolean = True) As String
         '*******************************************************************************
