@@ -127,13 +127,13 @@ Public Module Example
         Show("mGetTime(""3725"")", mString.mGetTime("3725"))
         Dim html As String = "<img src='/pic/a.jpg'><img src=""http://other.cn/b.jpg"">"
         mString.mFilterImg(html)
-        Show("mFilterImg", html)
+        Show("mString.mFilterImg", html)
 
         Console.WriteLine("== mString2")
         Dim html2 As String = "<p><img src='pic/a.jpg'> and <img src=""http://www.example.com/b.jpg""></p>"
         Show("mGetImgSrc", mString2.mGetImgSrc(html2))
         mString2.mFilterImg(html2)
-        Show("mFilterImg", html2)
+        Show("mString2.mFilterImg", html2)
         Dim mail As String = "write to <Li.Si@mail.example.com>!"
         Show("misVaildateEmail", mString2.misVaildateEmail(mail) & " " & mail)
         Show("mReRange("",a,,b,"")", mString2.mReRange(",a,,b,"))
