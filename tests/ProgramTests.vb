@@ -91,6 +91,7 @@ Public Class ProgramTests
         Dim form As FrmLogin = Nothing
         Assert.Equal(-1, Login("demo", "admin", "wrong", form))
         Assert.False(form.misValidate)
+        Assert.Equal("", CommonModule.ws.mGetiperver("no such organisation"))
         form.Show()
         form.Button2.PerformClick()
         Assert.False(form.Visible)

@@ -2,6 +2,8 @@ Public Class mainForm
 
     <System.STAThread()> _
     Public Shared Sub Main()
+        '窗口事件中的错误显示其信息后程序继续运行
+        AddHandler System.Windows.Forms.Application.ThreadException, Sub(sender, e) MsgBox(e.Exception.Message, MsgBoxStyle.OKOnly + MsgBoxStyle.Critical, "警告")
         System.Windows.Forms.Application.Run(New mainForm)
     End Sub
 
