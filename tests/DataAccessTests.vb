@@ -119,7 +119,7 @@ Public Class DataAccessTests
         Assert.Equal("已回复", mFormat.mStat1(2, "1"))
     End Sub
 
-    Private Shared Function Folder() As String
+    Friend Shared Function Folder() As String
         Dim path1 As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(path1)
         Return path1

@@ -48,10 +48,11 @@ Public Class LibraryTests
         form.Close()
     End Sub
 
+    ''' <summary>
+    ''' A new folder, with its closing separator as mZip wants it.
+    ''' </summary>
     Private Shared Function Folder() As String
-        Dim path1 As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
-        Directory.CreateDirectory(path1)
-        Return path1
+        Return DataAccessTests.Folder() & Path.DirectorySeparatorChar
     End Function
 
     <Fact>

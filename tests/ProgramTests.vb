@@ -15,8 +15,8 @@ Public Class ProgramTests
     Public Sub New(ByVal server As CrmServerFixture)
     End Sub
 
-    Friend Shared Function Run(ByVal target As Object, ByVal name As String) As Object
-        Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, Nothing)
+    Friend Shared Function Run(ByVal target As Object, ByVal name As String, ByVal ParamArray args As Object()) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, args)
     End Function
 
     ''' <summary>
@@ -106,12 +106,12 @@ Public Class ProgramTests
         CommonModule.orgName = "o1"
         CommonModule.UserName = "u1"
         Dim form As New FrmLogin
-        form.GetType().GetMethod("mUpdateUser", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {"p"})
+        Run(form, "mUpdateUser", "p")
         ms.mSqlStr = "select lastlogin from mysystable"
         Dim first As String = ""
         ms.mSqlExe("", first)
         Threading.Thread.Sleep(1100)
-        form.GetType().GetMethod("mUpdateUser", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {"p"})
+        Run(form, "mUpdateUser", "p")
         Dim second As String = ""
         ms.mSqlExe("", second)
         Dim count As String = ""

@@ -55,7 +55,11 @@ Module CrmServer
             w.WriteStartElement(call1.LocalName & "Result", Ns)
             Select Case call1.LocalName
                 Case "mGetiperver"
-                    If Scalar("select id from org where name=@p0", Arg(call1, "OrgName")) IsNot Nothing Then
+                    Dim org As Object
+                    Using cmd As SqliteCommand = Command("select id from org where name=@p0", Arg(call1, "OrgName"))
+                        org = cmd.ExecuteScalar()
+                    End Using
+                    If org IsNot Nothing Then
                         w.WriteString(mAddress & If(mPort = "80", "", ":" & mPort))
                     End If
                 Case "login"
@@ -67,7 +71,10 @@ Module CrmServer
                     End Using
                     CType(ds, Xml.Serialization.IXmlSerializable).WriteXml(w)
                 Case "usbkey"
-                    Dim count As Integer = Execute("update crm_yh set usbkey=@p0 where id=@p1 and orgid=@p2", Arg(call1, "key"), Arg(call1, "userid"), Arg(call1, "orgid"))
+                    Dim count As Integer
+                    Using cmd As SqliteCommand = Command("update crm_yh set usbkey=@p0 where id=@p1 and orgid=@p2", Arg(call1, "key"), Arg(call1, "userid"), Arg(call1, "orgid"))
+                        count = cmd.ExecuteNonQuery()
+                    End Using
                     w.WriteString(If(count = 0, "failed", "ok"))
             End Select
             w.WriteEndElement()
@@ -92,8 +99,7 @@ Module CrmServer
     ''' A LoginResult: userID is the account's id, or empty for a wrong organisation, name or password.
     ''' </summary>
     Private Sub Login(ByVal w As XmlWriter, ByVal orgName As String, ByVal userName As String, ByVal password As String)
-        Using cmd As New SqliteCommand("select crm_yh.id, org.id, crm_qm, usertype from crm_yh join org on org.id=crm_yh.orgid where org.name=@p0 and crm_yhname=@p1 and password=@p2", mDb)
-            AddValues(cmd, orgName, userName, password)
+        Using cmd As SqliteCommand = Command("select crm_yh.id, org.id, crm_qm, usertype from crm_yh join org on org.id=crm_yh.orgid where org.name=@p0 and crm_yhname=@p1 and password=@p2", orgName, userName, password)
             Using r As SqliteDataReader = cmd.ExecuteReader()
                 If Not r.Read() Then
                     w.WriteElementString("userID", Ns, "")
@@ -117,24 +123,15 @@ Module CrmServer
         Return e(0).InnerText
     End Function
 
-    Private Sub AddValues(ByVal cmd As SqliteCommand, ByVal ParamArray values As String())
+    ''' <summary>
+    ''' A command on the stand-in's data with values for @p0, @p1, ...
+    ''' </summary>
+    Private Function Command(ByVal sql As String, ByVal ParamArray values As String()) As SqliteCommand
+        Dim cmd As New SqliteCommand(sql, mDb)
         For i As Integer = 0 To values.Length - 1
             cmd.Parameters.AddWithValue("@p" & i, values(i))
         Next
-    End Sub
-
-    Private Function Scalar(ByVal sql As String, ByVal ParamArray values As String()) As Object
-        Using cmd As New SqliteCommand(sql, mDb)
-            AddValues(cmd, values)
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
-    Private Function Execute(ByVal sql As String, ByVal ParamArray values As String()) As Integer
-        Using cmd As New SqliteCommand(sql, mDb)
-            AddValues(cmd, values)
-            Return cmd.ExecuteNonQuery()
-        End Using
+        Return cmd
     End Function
 
 End Module

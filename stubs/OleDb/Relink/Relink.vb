@@ -12,21 +12,18 @@ Module Relink
         Dim standIn As AssemblyNameDefinition = AssemblyDefinition.ReadAssembly(args(0)).Name
         For Each target As String In args.Skip(1)
             If Path.GetFileName(target) = Path.GetFileName(args(0)) Then Continue For
-            Dim changed As Boolean = False
             Using assembly As AssemblyDefinition = AssemblyDefinition.ReadAssembly(target, New ReaderParameters With {.InMemory = True})
                 Dim module1 As ModuleDefinition = assembly.MainModule
-                For Each ref As TypeReference In module1.GetTypeReferences()
-                    If ref.Namespace = "System.Data.OleDb" AndAlso ref.Scope.Name = "System.Data" Then
-                        Dim scope As AssemblyNameReference = module1.AssemblyReferences.FirstOrDefault(Function(a) a.Name = standIn.Name)
-                        If scope Is Nothing Then
-                            scope = New AssemblyNameReference(standIn.Name, standIn.Version)
-                            module1.AssemblyReferences.Add(scope)
-                        End If
-                        ref.Scope = scope
-                        changed = True
+                Dim refs As TypeReference() = module1.GetTypeReferences().Where(Function(r) r.Namespace = "System.Data.OleDb" AndAlso r.Scope.Name = "System.Data").ToArray()
+                If refs.Length > 0 Then
+                    Dim scope As AssemblyNameReference = module1.AssemblyReferences.FirstOrDefault(Function(a) a.Name = standIn.Name)
+                    If scope Is Nothing Then
+                        scope = New AssemblyNameReference(standIn.Name, standIn.Version)
+                        module1.AssemblyReferences.Add(scope)
                     End If
-                Next
-                If changed Then
+                    For Each ref As TypeReference In refs
+                        ref.Scope = scope
+                    Next
                     assembly.Write(target)
                     Console.WriteLine("relinked OleDb in " & target)
                 End If
