@@ -135,7 +135,8 @@ Namespace Infragistics.Win.UltraWinGrid
 
     ''' <summary>
     ''' A table grid on DataGridView: shows DataSource + DataMember, raises DoubleClickCell with the
-    ''' double-clicked row made active.
+    ''' double-clicked row made active. Cells are not edited in place, so that a second double-click
+    ''' on the active cell reaches the grid and not an editing box.
     ''' </summary>
     Public Class UltraGrid
         Inherits DataGridView
@@ -146,6 +147,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Public Sub New()
             DisplayLayout = New UltraGridLayout(Me)
             AllowUserToAddRows = False
+            [ReadOnly] = True
         End Sub
 
         Public ReadOnly Property ActiveRow As UltraGridRow
