@@ -91,7 +91,7 @@ Public Class ProgramTests
         Dim form As FrmLogin = Nothing
         Assert.Equal(-1, Login("demo", "admin", "wrong", form))
         Assert.False(form.misValidate)
-        Assert.Equal("", CommonModule.ws.mGetiperver("no such organisation"))
+        Assert.Equal(-1, Login("nosuch", "admin", "admin"))
         form.Show()
         form.Button2.PerformClick()
         Assert.False(form.Visible)
@@ -127,7 +127,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub SearchListsMatchingAccountsWithCaptions()
+    Public Sub SearchListsMatchingAccountsWithCaptionsOrFailsAtOnce()
         Login("demo", "admin", "admin")
         Using form As New UsbKeyMain
             form.Show()
@@ -139,6 +139,9 @@ Public Class ProgramTests
             Assert.Equal("lisi", Assert.Single(rows.Rows)("crm_yhname"))
             Assert.False(form.TGrid.Columns(0).Visible)
             Assert.Equal({"用户名", "用户全名", "用户简档", "用户角色", "Usbkey"}, form.TGrid.Columns.Cast(Of Windows.Forms.DataGridViewColumn)().Skip(1).Select(Function(c) c.HeaderText))
+            CType(form.g1.Controls("op0"), UltraComboEditor).SelectedIndex = 1
+            form.g1.Controls.OfType(Of Windows.Forms.TextBox)().Single().Text = "zhang san"
+            Assert.Contains("syntax error", Assert.Throws(Of Web.Services.Protocols.SoapException)(Sub() form.Button1.PerformClick()).Message)
         End Using
     End Sub
 

@@ -1,7 +1,8 @@
 ' Stand-in for the CRM's web service Crm_Service, which cannot be had here: a console program
 ' serving mGetiperver, login, query and usbkey (only those) as SOAP 1.1, document/literal wrapped,
 ' at http://<Address>:<Port>/crm_server/crm_service.asmx, over its own SQLite data made from
-' seed.sql at each start. Any other operation gets a SOAP fault.
+' seed.sql at each start. mGetiperver gives this server's address for any organisation; login
+' refuses an unknown one. Any other operation, or one that fails, gets a SOAP fault.
 Imports System.Configuration
 Imports System.IO
 Imports System.Net
@@ -45,55 +46,77 @@ Module CrmServer
         request.Load(context.Request.InputStream)
         Dim body As XmlElement = CType(request.GetElementsByTagName("Body", SoapNs)(0), XmlElement)
         Dim call1 As XmlElement = CType(body.FirstChild, XmlElement)
-        Dim output As New MemoryStream
-        Dim w As XmlWriter = XmlWriter.Create(output, New XmlWriterSettings With {.Encoding = New UTF8Encoding(False)})
-        w.WriteStartElement("soap", "Envelope", SoapNs)
-        w.WriteStartElement("Body", SoapNs)
-        Dim status As Integer = 200
+        Dim status As Integer = 500
+        Dim output As MemoryStream
         If call1.NamespaceURI = Ns AndAlso {"mGetiperver", "login", "query", "usbkey"}.Contains(call1.LocalName) Then
-            w.WriteStartElement(call1.LocalName & "Response", Ns)
-            w.WriteStartElement(call1.LocalName & "Result", Ns)
-            Select Case call1.LocalName
-                Case "mGetiperver"
-                    Dim org As Object
-                    Using cmd As SqliteCommand = Command("select id from org where name=@p0", Arg(call1, "OrgName"))
-                        org = cmd.ExecuteScalar()
-                    End Using
-                    If org IsNot Nothing Then
-                        w.WriteString(mAddress & If(mPort = "80", "", ":" & mPort))
-                    End If
-                Case "login"
-                    Login(w, Arg(call1, "orgname"), Arg(call1, "username"), Arg(call1, "password"))
-                Case "query"
-                    Dim ds As New DataSet
-                    Using adapter As New SqliteDataAdapter(Arg(call1, "queryString"), mDb)
-                        adapter.Fill(ds, "result")
-                    End Using
-                    CType(ds, Xml.Serialization.IXmlSerializable).WriteXml(w)
-                Case "usbkey"
-                    Dim count As Integer
-                    Using cmd As SqliteCommand = Command("update crm_yh set usbkey=@p0 where id=@p1 and orgid=@p2", Arg(call1, "key"), Arg(call1, "userid"), Arg(call1, "orgid"))
-                        count = cmd.ExecuteNonQuery()
-                    End Using
-                    w.WriteString(If(count = 0, "failed", "ok"))
-            End Select
-            w.WriteEndElement()
-            w.WriteEndElement()
+            Try
+                output = Answer(call1)
+                status = 200
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString())
+                output = Fault("soap:Server", ex.Message)
+            End Try
         Else
-            status = 500
-            w.WriteStartElement("soap", "Fault", SoapNs)
-            w.WriteElementString("faultcode", "soap:Client")
-            w.WriteElementString("faultstring", "Unknown operation " & call1.LocalName)
-            w.WriteEndElement()
+            output = Fault("soap:Client", "Unknown operation " & call1.LocalName)
         End If
-        w.WriteEndElement()
-        w.WriteEndElement()
-        w.Flush()
         context.Response.StatusCode = status
         context.Response.ContentType = "text/xml; charset=utf-8"
         context.Response.OutputStream.Write(output.ToArray(), 0, CInt(output.Length))
         context.Response.Close()
     End Sub
+
+    ''' <summary>
+    ''' The envelope with the operation's response; throws where the operation fails.
+    ''' </summary>
+    Private Function Answer(ByVal call1 As XmlElement) As MemoryStream
+        Dim output As New MemoryStream
+        Dim w As XmlWriter = Envelope(output)
+        w.WriteStartElement(call1.LocalName & "Response", Ns)
+        w.WriteStartElement(call1.LocalName & "Result", Ns)
+        Select Case call1.LocalName
+            Case "mGetiperver"
+                w.WriteString(mAddress & If(mPort = "80", "", ":" & mPort))
+            Case "login"
+                Login(w, Arg(call1, "orgname"), Arg(call1, "username"), Arg(call1, "password"))
+            Case "query"
+                Dim ds As New DataSet
+                Using adapter As New SqliteDataAdapter(Arg(call1, "queryString"), mDb)
+                    adapter.Fill(ds, "result")
+                End Using
+                CType(ds, Xml.Serialization.IXmlSerializable).WriteXml(w)
+            Case "usbkey"
+                Dim count As Integer
+                Using cmd As SqliteCommand = Command("update crm_yh set usbkey=@p0 where id=@p1 and orgid=@p2", Arg(call1, "key"), Arg(call1, "userid"), Arg(call1, "orgid"))
+                    count = cmd.ExecuteNonQuery()
+                End Using
+                w.WriteString(If(count = 0, "failed", "ok"))
+        End Select
+        w.WriteEndDocument()
+        w.Flush()
+        Return output
+    End Function
+
+    ''' <summary>
+    ''' The envelope with a SOAP fault; its detail tells the proxy that the body, not a header, failed.
+    ''' </summary>
+    Private Function Fault(ByVal code As String, ByVal message As String) As MemoryStream
+        Dim output As New MemoryStream
+        Dim w As XmlWriter = Envelope(output)
+        w.WriteStartElement("soap", "Fault", SoapNs)
+        w.WriteElementString("faultcode", code)
+        w.WriteElementString("faultstring", message)
+        w.WriteElementString("detail", "")
+        w.WriteEndDocument()
+        w.Flush()
+        Return output
+    End Function
+
+    Private Function Envelope(ByVal output As MemoryStream) As XmlWriter
+        Dim w As XmlWriter = XmlWriter.Create(output, New XmlWriterSettings With {.Encoding = New UTF8Encoding(False)})
+        w.WriteStartElement("soap", "Envelope", SoapNs)
+        w.WriteStartElement("Body", SoapNs)
+        Return w
+    End Function
 
     ''' <summary>
     ''' A LoginResult: userID is the account's id, or empty for a wrong organisation, name or password.
