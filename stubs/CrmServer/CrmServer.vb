@@ -50,7 +50,7 @@ Module CrmServer
         Dim output As MemoryStream
         If call1.NamespaceURI = Ns AndAlso {"mGetiperver", "login", "query", "usbkey"}.Contains(call1.LocalName) Then
             Try
-                output = Answer(call1)
+                output = Envelope(Sub(w) Answer(w, call1))
                 status = 200
             Catch ex As Exception
                 Console.WriteLine(ex.ToString())
@@ -66,11 +66,9 @@ Module CrmServer
     End Sub
 
     ''' <summary>
-    ''' The envelope with the operation's response; throws where the operation fails.
+    ''' Writes the operation's response; throws where the operation fails.
     ''' </summary>
-    Private Function Answer(ByVal call1 As XmlElement) As MemoryStream
-        Dim output As New MemoryStream
-        Dim w As XmlWriter = Envelope(output)
+    Private Sub Answer(ByVal w As XmlWriter, ByVal call1 As XmlElement)
         w.WriteStartElement(call1.LocalName & "Response", Ns)
         w.WriteStartElement(call1.LocalName & "Result", Ns)
         Select Case call1.LocalName
@@ -91,31 +89,32 @@ Module CrmServer
                 End Using
                 w.WriteString(If(count = 0, "failed", "ok"))
         End Select
-        w.WriteEndDocument()
-        w.Flush()
-        Return output
-    End Function
+    End Sub
 
     ''' <summary>
     ''' The envelope with a SOAP fault; its detail tells the proxy that the body, not a header, failed.
     ''' </summary>
     Private Function Fault(ByVal code As String, ByVal message As String) As MemoryStream
-        Dim output As New MemoryStream
-        Dim w As XmlWriter = Envelope(output)
-        w.WriteStartElement("soap", "Fault", SoapNs)
-        w.WriteElementString("faultcode", code)
-        w.WriteElementString("faultstring", message)
-        w.WriteElementString("detail", "")
-        w.WriteEndDocument()
-        w.Flush()
-        Return output
+        Return Envelope(Sub(w)
+                            w.WriteStartElement("soap", "Fault", SoapNs)
+                            w.WriteElementString("faultcode", code)
+                            w.WriteElementString("faultstring", message)
+                            w.WriteElementString("detail", "")
+                        End Sub)
     End Function
 
-    Private Function Envelope(ByVal output As MemoryStream) As XmlWriter
+    ''' <summary>
+    ''' A SOAP envelope whose body the given writer fills.
+    ''' </summary>
+    Private Function Envelope(ByVal body As Action(Of XmlWriter)) As MemoryStream
+        Dim output As New MemoryStream
         Dim w As XmlWriter = XmlWriter.Create(output, New XmlWriterSettings With {.Encoding = New UTF8Encoding(False)})
         w.WriteStartElement("soap", "Envelope", SoapNs)
         w.WriteStartElement("Body", SoapNs)
-        Return w
+        body(w)
+        w.WriteEndDocument()
+        w.Flush()
+        Return output
     End Function
 
     ''' <summary>
