@@ -37,7 +37,7 @@ Public Class SearchBar
         v.DisplayText = "--不限--"
         v.DataValue = "-1"
         mop.Items.Add(v)
-        For i = 0 To marr.GetUpperBound(0) - 1
+        For i = 0 To marr.GetUpperBound(0)
             ' A blank display text ends the list.
             If marr(i, 0) = "" Then Exit For
             v = New ValueListItem
@@ -55,7 +55,7 @@ Public Class SearchBar
         v.DisplayText = "--不限--"
         v.DataValue = "-1"
         mop.Items.Add(v)
-        For i = 0 To marr.GetUpperBound(0) - 1
+        For i = 0 To marr.GetUpperBound(0)
             If marr(i, 0) = "" Then Exit For
             v = New ValueListItem
             v.DisplayText = marr(i, 0)
