@@ -49,8 +49,11 @@ Public Class DataAccessTests
         Assert.StartsWith("0x", mString.mCode("secret"))
         Assert.Equal("<a href='mailto:a@b.cn'>a@b.cn</a>", mString.mEmail("a@b.cn"))
         Assert.Equal("", mString.mHref(""))
+        Assert.Equal("<a href='mailto:a&lt;b@c.cn'>a&lt;b@c.cn</a>", mString.mEmail("a<b@c.cn"))
+        Assert.Equal("<a href='http://x.cn/?a=1&amp;b=2' target='_blank'>http://x.cn/?a=1&amp;b=2</a>", mString.mHref("http://x.cn/?a=1&b=2"))
+        Assert.Equal("javascript:alert(1)", mString.mHref("javascript:alert(1)"))
         Assert.Equal("03,12", mString.mLoc(3, 12))
-        Assert.Equal("<img src='http://www.example.com/pic/a.jpg'><img src=""http://other.cn/b.jpg"">", ExampleLine("mString.mFilterImg"))
+        Assert.Equal("<img src='http://www.example.com/pic/a.jpg'><img src=""https://other.cn/b.jpg""><img src='http://www.example.com/pic/a.jpg'>", ExampleLine("mString.mFilterImg"))
     End Sub
 
     <Fact>
@@ -63,7 +66,7 @@ Public Class DataAccessTests
     <Fact>
     Public Sub String2Helpers()
         Assert.Equal("pic/a.jpg,http://x.cn/b.jpg", mString2.mGetImgSrc("<img src='pic/a.jpg'><img src=""http://x.cn/b.jpg"">"))
-        Assert.Equal("<p><img src='http://www.example.com/pic/a.jpg'> and <img src=""http://www.example.com/b.jpg""></p>", ExampleLine("mString2.mFilterImg"))
+        Assert.Equal("<p><img src='http://www.example.com/pic/a.jpg'> and <img src=""https://www.example.com/b.jpg""><img src='http://www.example.com/pic/a.jpg'></p>", ExampleLine("mString2.mFilterImg"))
         Assert.Equal("a,b", mString2.mReRange(",a,,b,"))
     End Sub
 
@@ -93,6 +96,7 @@ Public Class DataAccessTests
     Public Sub ClearStringReplacesFromStartToEndMarker()
         Assert.Equal("a</b>c-</b>", mString2.mClearString("a<b>1</b>c-<b>2</b>", "<b>", "</b>", ""))
         Assert.Equal("a<b", mString2.mClearString("a<b", "<b>", "</b>", ""))
+        Assert.Equal("a|b", mString2.mClearString("a|x|b", "|", "|", ""))
     End Sub
 
     <Fact>
@@ -199,14 +203,14 @@ Public Class DataAccessTests
     <Fact>
     Public Sub ImagesAreStoredAndShown()
         Assert.Equal("40x20 and 20x10", ExampleLine("mInputImage"))
-        Assert.Matches("^image/jpeg, [1-9][0-9]* bytes$", ExampleLine("mShowImage"))
+        Assert.Matches("^image/png, [1-9][0-9]* bytes$", ExampleLine("mShowImage"))
     End Sub
 
     <Fact>
     Public Sub ValidateCodeMakesCodeAndPicture()
         Dim code As String = ValidateCode.RndNum(6)
         Assert.Matches("^[0-9A-Z]{6}$", code)
-        Assert.Matches("^image/jpeg, [1-9][0-9]* bytes$", ExampleLine("a(""AB12"")"))
+        Assert.Matches("^image/png, [1-9][0-9]* bytes$", ExampleLine("a(""AB12"")"))
     End Sub
 
     <Fact>
@@ -244,6 +248,9 @@ Public Class DataAccessTests
         Dim unreachable As New mEmail With {.mFrom = "crm@example.com", .mTo = "u@example.com", .mSmtpServer = "127.0.0.1"}
         unreachable.mSendMail()
         Assert.NotNull(unreachable.mMailErrmsg)
+        Dim noAttachment As New mEmail With {.mFrom = "crm@example.com", .mTo = "u@example.com", .mSmtpServer = "127.0.0.1", .Att = Path.Combine(Folder(), "none.txt")}
+        noAttachment.mSendMail()
+        Assert.NotNull(noAttachment.mMailErrmsg)
     End Sub
 
 End Class

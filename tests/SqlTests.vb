@@ -87,13 +87,16 @@ Public Class SqlTests
         Dim da As OleDbDataAdapter = ms.mGetDataAdapter("", "select * from t")
         ms.keyName = "id"
         Dim dt As New DataTable("t")
+        Exec("insert into t values (4, 'four', 'n4')")
         da.Fill(dt)
         Exec("update t set note='other' where id=1")
         Exec("delete from t where id=2")
         dt.Rows(0)("name") = "uno"
         dt.Rows(1)("name") = "dos"
         dt.Rows(2)("name") = "uno"
+        dt.Rows(3).SetModified()
         da.Update(dt)
+        Assert.Equal("", dt.Rows(3).RowError)
         Assert.Equal("", dt.Rows(0).RowError)
         Assert.Equal("uno|other", Exec("select name || '|' || note from t where id=1", ""))
         Assert.Equal("Conflict on Update operation- can't find a record with key =2", dt.Rows(1).RowError)

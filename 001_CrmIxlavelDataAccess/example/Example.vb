@@ -125,12 +125,12 @@ Public Module Example
         Show("mHref(""http://x.cn"")", mString.mHref("http://x.cn"))
         Show("mLoc(3, 12)", mString.mLoc(3, 12))
         Show("mGetTime(""3725"")", mString.mGetTime("3725"))
-        Dim html As String = "<img src='/pic/a.jpg'><img src=""http://other.cn/b.jpg"">"
+        Dim html As String = "<img src='/pic/a.jpg'><img src=""https://other.cn/b.jpg""><img src='/pic/a.jpg'>"
         mString.mFilterImg(html)
         Show("mString.mFilterImg", html)
 
         Console.WriteLine("== mString2")
-        Dim html2 As String = "<p><img src='pic/a.jpg'> and <img src=""http://www.example.com/b.jpg""></p>"
+        Dim html2 As String = "<p><img src='pic/a.jpg'> and <img src=""https://www.example.com/b.jpg""><img src='pic/a.jpg'></p>"
         Show("mGetImgSrc", mString2.mGetImgSrc(html2))
         mString2.mFilterImg(html2)
         Show("mString2.mFilterImg", html2)

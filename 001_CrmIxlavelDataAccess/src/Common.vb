@@ -15,6 +15,7 @@ Imports System.Configuration
 Public Class mImage
     Private Function createThumnail(ByVal ImageStream As Stream, ByVal tWidth As Double, ByVal tHeight As Double) As Stream
         Dim img As System.Drawing.Image
+        ImageStream.Position = 0
         img = System.Drawing.Image.FromStream(ImageStream)
         '目标高度
         Dim thumbnailImageheight As Double
@@ -27,6 +28,7 @@ Public Class mImage
         textBmp.Save(ms, ImageFormat.Jpeg)
         img.Dispose()
         textBmp.Dispose()
+        ms.Position = 0
         createThumnail = ms
         Return ms
     End Function
@@ -47,7 +49,7 @@ Public Class mImage
 
         '写到客户端
         HttpContext.Current.Response.ClearContent()
-        HttpContext.Current.Response.ContentType = "image/jpeg"
+        HttpContext.Current.Response.ContentType = "image/png"
         HttpContext.Current.Response.BinaryWrite(ms.ToArray())
         HttpContext.Current.Response.End()
 
@@ -66,10 +68,12 @@ Public Class mImage
         Try
 
             Dim ms As Stream = createThumnail(mStream, mWidth, mHeight)
+            img.Dispose()
             img = New Bitmap(ms)
             img.Save(mPath)
 
             ms = createThumnail(mStream, mWidth / 2, mHeight / 2)
+            img.Dispose()
             img = New Bitmap(ms)
             img.Save(msPath)
         Catch ex As Exception
@@ -91,10 +95,10 @@ Public Class mString
         If msrc = "" Then
             Exit Function
         Else
-            For Each subitem As String In msrc.Split(",")
+            For Each subitem As String In msrc.Split(",").Distinct(StringComparer.CurrentCultureIgnoreCase)
                 Dim stemp As String
 
-                If Left(subitem, 7) <> "http://" Then
+                If Left(subitem, 7) <> "http://" And Left(subitem, 8) <> "https://" Then
                     '把自己的域名清空
                     stemp = Replace(subitem, "http://" + mdomian, "", 1, -1, CompareMethod.Text)
                     If Left(stemp, 1) = "/" Then
@@ -142,7 +146,7 @@ Public Class mString
                 Exit Function
             End If
 
-            If mDate2 = "1900-1-1" Then
+            If CDate(mvalue.ToString.Trim()) = #1/1/1900# Then
                 mDate2 = ""
             Else
                 mDate2 = CDate(mvalue.ToString.Trim()).ToString()
@@ -191,7 +195,7 @@ Public Class mString
         If mvalue = "" Then
             Return ""
         Else
-            Return "<a href='mailto:" + mvalue + "'>" + mvalue + "</a>"
+            Return "<a href='mailto:" + HttpUtility.HtmlEncode(mvalue) + "'>" + HttpUtility.HtmlEncode(mvalue) + "</a>"
         End If
 
 
@@ -201,8 +205,11 @@ Public Class mString
         mvalue = mTrim(mvalue)
         If mvalue = "" Then
             Return ""
+        ElseIf mvalue.IndexOf(":") > -1 And Not (mvalue.ToLower.StartsWith("http://") Or mvalue.ToLower.StartsWith("https://") Or mvalue.ToLower.StartsWith("ftp://")) Then
+            '脚本等其他协议的地址只显示文字
+            Return HttpUtility.HtmlEncode(mvalue)
         Else
-            Return "<a href='" + mvalue + "' target='_blank'>" + mvalue + "</a>"
+            Return "<a href='" + HttpUtility.HtmlEncode(mvalue) + "' target='_blank'>" + HttpUtility.HtmlEncode(mvalue) + "</a>"
         End If
     End Function
     Public Shared Function mCheck(ByVal mvalue) As String
@@ -380,7 +387,7 @@ Public Class ValidateCode
         Dim ms As New MemoryStream
         bm.Save(ms, ImageFormat.Png)
         HttpContext.Current.Response.ClearContent()
-        HttpContext.Current.Response.ContentType = "image/jpeg"
+        HttpContext.Current.Response.ContentType = "image/png"
         HttpContext.Current.Response.BinaryWrite(ms.ToArray())
         g.Dispose()
         bm.Dispose()

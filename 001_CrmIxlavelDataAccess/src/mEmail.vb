@@ -70,9 +70,10 @@ Public Class mEmail
         ' SmtpServer is shared, so it applies to every send in the process.
         SmtpMail.SmtpServer = mSmtpServer
         mailMsg = New MailMessage()
-        mCreateEmail()
-        ' Failures are not rethrown; the caller sees them only through mMailErrmsg.
+        ' Failures, an unreadable attachment among them, are not rethrown; the caller sees them
+        ' only through mMailErrmsg.
         Try
+            mCreateEmail()
             SmtpMail.Send(mailMsg)
             mailMsg = Nothing
 

@@ -89,6 +89,9 @@ Public Class mExeSQL
                     wheeterams.Add(param)
                 End If
             Next
+            ' A row with no changed column is left as the adapter has it (the command builder skips
+            ' it), because an empty SET is no statement.
+            If update.Length = 0 Then Exit Sub
 
             ' Construct Update
             sqlstr = "update " & currentRow.Table.TableName & " set " & update & " where " & where
@@ -202,7 +205,7 @@ Public Class mExeSQL
                         If Not e.StatementType = StatementType.Insert Then
                             originalvalue = e.Row(i, DataRowVersion.Original)
                         End If
-                        If Not e.StatementType = StatementType.Delete Then
+                        If e.StatementType = StatementType.Insert Then
                             originalvalue = e.Row(i, DataRowVersion.Current)
                         End If
                         Dim colchanged As Boolean = False
@@ -280,7 +283,8 @@ Public Class mExeSQL
             mGetDataTable = mdt
         Catch ex As Exception
             errmsg = ex.Message.ToString
-            If mlog Then mGlobals.mLog(ex, mSqlStr)
+            If Not Conn Is Nothing Then Conn.Close()
+            If mlog Then mGlobals.mLog(ex, sSQL)
         End Try
     End Function
 
@@ -315,7 +319,8 @@ Public Class mExeSQL
 
         Catch ex As Exception
             errmsg = ex.Message.ToString
-            If mlog Then mGlobals.mLog(ex, mSqlStr)
+            If Not Conn Is Nothing Then Conn.Close()
+            If mlog Then mGlobals.mLog(ex, sSQL)
         End Try
     End Function
 
@@ -347,7 +352,7 @@ Public Class mExeSQL
             mGetDataAdapter = mdrs
         Catch ex As Exception
             errmsg = ex.Message.ToString
-            If mlog Then mGlobals.mLog(ex, mSqlStr)
+            If mlog Then mGlobals.mLog(ex, sSQL)
         End Try
 
     End Function
@@ -478,6 +483,7 @@ Public Class mExeSQL
 
         Catch ex As Exception
             errmsg = ex.Message.ToString
+            If Not Conn Is Nothing Then Conn.Close()
             If mlog Then mGlobals.mLog(ex, mSqlStr)
         End Try
     End Sub

@@ -111,6 +111,10 @@ Public Class mFile
             End If
         Catch ex As Exception
             errmsg = ex.Message.ToString
+            Try
+                If Not mcws Is Nothing Then mcws.Close()
+            Catch
+            End Try
         End Try
     End Sub
 

@@ -10,12 +10,12 @@ Public Class mString2
         If msrc = "" Then
             Exit Function
         Else
-            For Each subitem As String In msrc.Split(",")
+            For Each subitem As String In msrc.Split(",").Distinct(StringComparer.CurrentCultureIgnoreCase)
                 Dim stemp As String
 
                 '把自己的域名清空
                 stemp = Replace(subitem, "http://" + mdomian, "", 1, -1, CompareMethod.Text)
-                If Left(subitem, 7) <> "http://" Then
+                If Left(subitem, 7) <> "http://" And Left(subitem, 8) <> "https://" Then
                     If Left(stemp, 1) = "/" Then
                         stemp = "http://" + mdomian + stemp
                     Else
@@ -90,7 +90,7 @@ Public Class mString2
         Dim intStep1 As Integer, RetureString As String, intStep2 As Integer
 
         '初始化变量
-        intStep1 = 1
+        intStep1 = 0
         intStep2 = 0
 
         '定在 MatchString 在 InputString 出现的次数
@@ -115,7 +115,7 @@ Public Class mString2
                 End If
                 '初始化定位变量
                 intStep2 = 0
-                intStep1 = 1
+                intStep1 = 0
             End If
         End While
 
@@ -159,8 +159,10 @@ Public Class mString2
             '取得相匹配的长度
             Strlen = StopPos - Start - StartString.Length
 
+            '空的匹配跳过
             If Strlen < 1 Then
-                Exit While
+                Start = StopPos
+                Continue While
             End If
             If Temp <> "" Then
                 Temp = Temp + "," + Mid(InputString, Start + StartString.Length, StopPos - Start - StartString.Length)
@@ -199,7 +201,7 @@ Public Class mString2
             End If
 
             '转到 EndString 所在的位置
-            StopPos = InStr(Start, InputString, EndString, 1)
+            StopPos = InStr(Start + Len(StartString), InputString, EndString, 1)
             '判断是否已经到该字符串的末尾
             If StopPos = 0 Then
                 Exit While
