@@ -20,18 +20,42 @@ Public Class ProgramTests
     End Function
 
     ''' <summary>
-    ''' 登陆 as FrmLogin's worker does it; gives the status it reports (the user id, or -1).
+    ''' A CRM web service address where nothing answers.
+    ''' </summary>
+    Private Const NoServer As String = "http://127.0.0.1:1/crm_server/crm_service.asmx"
+
+    ''' <summary>
+    ''' 登陆 as FrmLogin's worker does it with what the dialog read; gives the status it reports
+    ''' (the user id, or -1; 0 when it reports none).
     ''' </summary>
     Private Shared Function Login(ByVal org As String, ByVal user As String, ByVal password As String, Optional ByRef form As FrmLogin = Nothing) As Integer
         Dim status As Integer
         form = New FrmLogin
-        form.tsorgname.Text = org
-        form.tsUserName.Text = user
-        form.tsPassWord.Text = password
+        CommonModule.orgName = org
+        CommonModule.UserName = user
+        form.mPass = password
         AddHandler form.ehThreadStatus, Sub(s) status = s
         Run(form, "mGetServer")
         Return status
     End Function
+
+    ''' <summary>
+    ''' Runs a shown form's worker as its button does, on a thread of its own while this, the
+    ''' window's thread, handles messages; a control used from the worker throws.
+    ''' </summary>
+    Private Shared Sub OnWorker(ByVal form As Windows.Forms.Form, ByVal name As String)
+        form.Show()
+        Windows.Forms.Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Dim work As Task = Task.Run(Sub() Run(form, name))
+            While Not work.IsCompleted
+                Windows.Forms.Application.DoEvents()
+            End While
+            work.Wait()
+        Finally
+            Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+        End Try
+    End Sub
 
     Private Shared Function ServerKey(ByVal id As String) As String
         Return CommonModule.ws.query("select usbkey from crm_yh where id=" & id).Tables("result").Rows(0)(0).ToString()
@@ -49,7 +73,7 @@ Public Class ProgramTests
     Private Shared Function ClearKey(ByVal userId As String) As FrmGenKey
         Dim key As New FrmGenKey With {.mCurUserID = userId, .mscKey = False}
         AddHandler key.ehThreadStatus, AddressOf key.Status
-        Run(key, "mGetServer")
+        OnWorker(key, "mGetServer")
         Return key
     End Function
 
@@ -69,6 +93,11 @@ Public Class ProgramTests
         Assert.Equal(1, Login("demo", "admin", "admin", form))
         Assert.True(form.misValidate)
         Assert.Equal("系统管理员", CommonModule.UserType)
+        form.btnSubmit.Enabled = False
+        AddHandler form.ehThreadStatus, AddressOf form.Status
+        OnWorker(form, "mGetServer")
+        Assert.True(form.btnSubmit.Enabled)
+        form.Close()
         Using main As New mainForm
             main.mEnabled()
             Assert.True(main.usbkeymenu.Enabled)
@@ -87,11 +116,15 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub WrongPasswordOrCancelLeavesLoggedOut()
+    Public Sub WrongPasswordNoServerOrCancelLeavesLoggedOut()
         Dim form As FrmLogin = Nothing
         Assert.Equal(-1, Login("demo", "admin", "wrong", form))
         Assert.False(form.misValidate)
         Assert.Equal(-1, Login("nosuch", "admin", "admin"))
+        CommonModule.ws.Url = NoServer
+        Assert.Equal(0, Login("demo", "admin", "admin", form))
+        CommonModule.ws = Nothing
+        Assert.False(form.misValidate)
         form.Show()
         form.Button2.PerformClick()
         Assert.False(form.Visible)
@@ -107,6 +140,10 @@ Public Class ProgramTests
         CommonModule.UserName = "u1"
         Dim form As New FrmLogin
         Run(form, "mUpdateUser", "p")
+        Dim password As String = ""
+        ms.mSqlStr = "select mpassword from mysystable"
+        ms.mSqlExe("", password)
+        Assert.NotEqual("p", password)
         ms.mSqlStr = "select lastlogin from mysystable"
         Dim first As String = ""
         ms.mSqlExe("", first)
@@ -175,7 +212,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub ClearKeyEmptiesItForServerAndGrid()
+    Public Sub ClearKeyEmptiesItForServerAndGridOrFailsWithNoServer()
         Login("demo", "admin", "admin")
         GenKey("3", "xyz")
         Dim key As FrmGenKey = ClearKey("3")
@@ -183,6 +220,11 @@ Public Class ProgramTests
         Assert.True(key.mIsrealValidate)
         Assert.Equal("", key.mReturnUsbKey)
         Assert.Equal("", ServerKey("3"))
+        CommonModule.ws.Url = NoServer
+        key = ClearKey("3")
+        CommonModule.ws = Nothing
+        Assert.Equal("清除USBKEY失败！！", key.lbmessage.Text)
+        Assert.False(key.mIsrealValidate)
     End Sub
 
     <Fact>
@@ -194,6 +236,13 @@ Public Class ProgramTests
         key = ClearKey("99")
         Assert.Equal("清除USBKEY失败！！", key.lbmessage.Text)
         Assert.False(key.mIsrealValidate)
+    End Sub
+
+    <Fact>
+    Public Sub RegisteringAFileNotInTheSystemFolderReturnsTheCopyError()
+        Dim cmd As New ClsCommand
+        Assert.NotEmpty(cmd.mRegFile("nosuch.dll"))
+        Assert.NotEmpty(cmd.mUnRegFile("nosuch.dll"))
     End Sub
 
     <Fact>

@@ -24,6 +24,7 @@ Public Class ClsCommand
         objProcess = Process.Start(OSI)
         objProcess.WaitForInputIdle()
         objProcess.WaitForExit()
+        objProcess.Close()
     End Function
     ''' <summary>
     ''' Synchronized, so callbacks from the output and error streams never run at once on this
@@ -39,9 +40,10 @@ Public Class ClsCommand
             Else
                 Dim byteLen As Int32 = myStream.stream.BaseStream.EndRead(s)
                 Dim szMessage As String = System.Text.Encoding.Default.GetString(myStream.bytes, 0, byteLen)
-                ' The callback starts the next read itself. Any exception, for example after the
-                ' streams are closed, is swallowed and stops the chain.
-                myStream.stream.BaseStream.BeginRead(myStream.bytes, 0, 0, AddressOf CBstream, myStream)
+                ' The callback starts the next read itself until the stream ends (a read of 0
+                ' bytes). Any exception, for example after the streams are closed, is swallowed and
+                ' stops the chain.
+                If byteLen > 0 Then myStream.stream.BaseStream.BeginRead(myStream.bytes, 0, myStream.bytes.Length, AddressOf CBstream, myStream)
             End If
         Catch ex As Exception
         End Try
@@ -59,6 +61,7 @@ Public Class ClsCommand
         If mFileName <> "" Then
             mFolder = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
             Crm_Ixlavel.DataAccess.mFile.mCopy(mFileName, mFolder & "\" & mFileName, sErr)
+            If Not Crm_Ixlavel.DataAccess.mFile.mIsExist(mFolder & "\" & mFileName) Then Return sErr
         End If
         RegProc = New Process()
         ' cmd runs hidden with all three streams redirected, so no console or error dialog
@@ -78,8 +81,8 @@ Public Class ClsCommand
         mStreamError.stream = RegProc.StandardError
         ' AutoFlush sends each WriteLine to cmd straight away.
         mSI.AutoFlush = True
-        mStreamOutput.stream.BaseStream.BeginRead(mStreamOutput.bytes, 0, 0, AddressOf CBstream, mStreamOutput)
-        mStreamError.stream.BaseStream.BeginRead(mStreamError.bytes, 0, 0, AddressOf CBstream, mStreamError)
+        mStreamOutput.stream.BaseStream.BeginRead(mStreamOutput.bytes, 0, mStreamOutput.bytes.Length, AddressOf CBstream, mStreamOutput)
+        mStreamError.stream.BaseStream.BeginRead(mStreamError.bytes, 0, mStreamError.bytes.Length, AddressOf CBstream, mStreamError)
         If mFileName <> "" Then
             ' The path is quoted so spaces in the system folder survive. /s suppresses regsvr32's
             ' message boxes.
@@ -87,7 +90,9 @@ Public Class ClsCommand
         Else
             mSI.WriteLine("dir")
         End If
-        ' Close releases this Process object without waiting for cmd to finish.
+        ' exit ends cmd once the command has run, and Close releases this Process object after it.
+        mSI.WriteLine("exit")
+        RegProc.WaitForExit()
         RegProc.Close()
         If Not mSI Is Nothing Then mSI.Close()
         If Not mStreamOutput Is Nothing Then mStreamOutput.stream.Close()
@@ -110,6 +115,7 @@ Public Class ClsCommand
             ' The file is copied into the system folder before unregistering, because regsvr32 /u
             ' works on the file at that path.
             Crm_Ixlavel.DataAccess.mFile.mCopy(mFileName, mFolder & "\" & mFileName, sErr)
+            If Not Crm_Ixlavel.DataAccess.mFile.mIsExist(mFolder & "\" & mFileName) Then Return sErr
         End If
         RegProc = New Process()
         PSI = New ProcessStartInfo("cmd.exe")
@@ -126,13 +132,15 @@ Public Class ClsCommand
         mStreamOutput.stream = RegProc.StandardOutput
         mStreamError.stream = RegProc.StandardError
         mSI.AutoFlush = True
-        mStreamOutput.stream.BaseStream.BeginRead(mStreamOutput.bytes, 0, 0, AddressOf CBstream, mStreamOutput)
-        mStreamError.stream.BaseStream.BeginRead(mStreamError.bytes, 0, 0, AddressOf CBstream, mStreamError)
+        mStreamOutput.stream.BaseStream.BeginRead(mStreamOutput.bytes, 0, mStreamOutput.bytes.Length, AddressOf CBstream, mStreamOutput)
+        mStreamError.stream.BaseStream.BeginRead(mStreamError.bytes, 0, mStreamError.bytes.Length, AddressOf CBstream, mStreamError)
         If mFileName <> "" Then
             mSI.WriteLine("regsvr32 /u /s """ & mFolder & "\" & mFileName & """")
         Else
             mSI.WriteLine("dir")
         End If
+        mSI.WriteLine("exit")
+        RegProc.WaitForExit()
         RegProc.Close()
         If Not mSI Is Nothing Then mSI.Close()
         If Not mStreamOutput Is Nothing Then mStreamOutput.stream.Close()

@@ -208,15 +208,17 @@ Module CommonModule
     '' webservices url
     Public mServerName As String = Crm_Ixlavel.DataAccess.mGlobals.mGetConfigure("WebUrl")
     ''' <summary>
-    ''' This value and mServerName are read from configuration when the module is first used.
+    ''' This value, mServerName and SoPin are read from configuration when the module is first used.
     ''' </summary>
     Public AccessData As String = Microsoft.VisualBasic.Compatibility.VB6.GetPath() & "\" & Crm_Ixlavel.DataAccess.mGlobals.mGetConfigure("AccessDataBase")
+    '' USB key 的管理员PIN
+    Public SoPin As String = Crm_Ixlavel.DataAccess.mGlobals.mGetConfigure("SoPin")
 
     Public Sub mGetWs()
         Dim strip As String
         Try
-            ' The proxy is built only once. If the lookup fails, ws is already assigned, so later
-            ' calls skip this block.
+            ' The proxy is built only once it is set up. If the lookup fails, ws is cleared, so the
+            ' next call tries again.
             If ws Is Nothing Then
                 ws = New webRefrece.Crm_Service
                 ' The URL uses the first address the host name resolves to, not the name itself.
@@ -232,6 +234,7 @@ Module CommonModule
             End If
 
         Catch ex As Exception
+            ws = Nothing
             MsgBox("不能连接服务器！！！")
         End Try
     End Sub

@@ -162,6 +162,9 @@ Public Class Express
 					flag = True
 				Case 4
 					i += 1
+					If i >= subStr.Length Then
+						Throw New Exception("表达式引号不对称!" + subStr)
+					End If
 					ch = subStr.Substring(i, 1)
 					While getCharType(ch) <> 4 And i < subStr.Length
 						word = word & CStr(ch)

@@ -14,6 +14,11 @@ Public Class FrmLogin
     End Sub
 
     Public Sub Status(ByVal mstat As Integer)
+        '登陆线程的状态在窗口线程中显示
+        If Me.InvokeRequired Then
+            Me.Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat)
+            Exit Sub
+        End If
         pg1.Value = 100
         btnSubmit.Enabled = True
         If mstat = -1 Then
@@ -31,6 +36,8 @@ Public Class FrmLogin
         Dim mErr, mResult, mStr As String
         Dim ms As New mExeSQL
         Dim mNow As String
+        '密码只保存加盐的散列
+        Dim mHash As New System.Security.Cryptography.Rfc2898DeriveBytes(mpass, 16, 10000)
         mNow = Now.ToString()
         ms.mAccessSqlini(AccessData)
         mStr = "select id from mysystable where "
@@ -46,7 +53,7 @@ Public Class FrmLogin
             mStr &= ",'" & OrgID & "'"
             mStr &= ",'" & UserID & "'"
             mStr &= ",'" & Now.ToString() & "'"
-            mStr &= ",'" & mQuote(mpass) & "')"
+            mStr &= ",'" & Convert.ToBase64String(mHash.Salt) & ":" & Convert.ToBase64String(mHash.GetBytes(20)) & "')"
             ms.mSqlStr = mStr
             ms.mSqlExe(mErr, "-1")
 
@@ -85,10 +92,7 @@ Public Class FrmLogin
 
     Private Sub mGetServer()
 
-        orgName = mString.mTrim(tsorgname.Text)
-        UserName = mString.mTrim(tsUserName.Text)
-        Me.mPass = mString.mTrim(tsPassWord.Text)
-
+        Try
         mGetWs()
         Dim mip As String
         mip = ws.mGetiperver(orgName)
@@ -112,11 +116,18 @@ Public Class FrmLogin
         Else
             RaiseEvent ehThreadStatus(-1)
         End If
+        Catch ex As Exception
+            '连接失败，下一次计时即提示连接不上服务器
+            mWaitTicks = 150
+        End Try
 
         '释放线程
         RemoveHandler ehThreadStatus, AddressOf Status
     End Sub
     Private Sub btnSubmit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
+        orgName = mString.mTrim(tsorgname.Text)
+        UserName = mString.mTrim(tsUserName.Text)
+        Me.mPass = mString.mTrim(tsPassWord.Text)
 
         '设置委托事件
         Dim mThread As New Threading.Thread(New Threading.ThreadStart(AddressOf mGetServer))

@@ -101,5 +101,6 @@ Public Class UsbKeyMain
         If objForm.mIsrealValidate Then
             Me.TGrid.ActiveRow.Cells(5).Value = mTrim(objForm.mReturnUsbKey)
         End If
+        objForm.Dispose()
     End Sub
 End Class

@@ -30,10 +30,15 @@ Public Class FrmGenKey
 
     Public Event ehThreadStatus(ByVal mstat As String, ByVal isexit As Boolean)
     Public Sub Status(ByVal mstat As String, ByVal isexit As Boolean)
+        ' A status raised on the worker thread is shown on the window's thread.
+        If Me.InvokeRequired Then
+            Me.Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat, isexit)
+            Exit Sub
+        End If
         Me.lbmessage.Text = mstat
-        ' Status ignores isexit. Any status event, even the opening progress message, sets mExit,
-        ' so the timer's next tick ends the wait.
-        mExit = True
+        ' When generating, the worker's opening message ends the wait and the timer's next tick
+        ' runs mGenKey. When clearing, only the final status (isexit) ends it.
+        If isexit Or mscKey Then mExit = True
 
     End Sub
     Private Sub mGetServer()
@@ -42,9 +47,14 @@ Public Class FrmGenKey
         Else
             RaiseEvent ehThreadStatus("开始清除USBKEY.....", False)
 
-            Dim mreturn As String = ws.usbkey(CommonModule.OrgID, mCurUserID, "")
-            ' The service signals failure only with the literal "failed", and any other reply
-            ' counts as success. Clearing sends an empty code.
+            Dim mreturn As String
+            Try
+                mreturn = ws.usbkey(CommonModule.OrgID, mCurUserID, "")
+            Catch ex As Exception
+                mreturn = "failed"
+            End Try
+            ' The service signals failure with the literal "failed", and any other reply counts
+            ' as success; a call that throws counts as "failed". Clearing sends an empty code.
             If mreturn = "failed" Then
                 mIsrealValidate = False
                 RaiseEvent ehThreadStatus("清除USBKEY失败！！", True)
@@ -53,7 +63,7 @@ Public Class FrmGenKey
                 mReturnUsbKey = ""
                 mIsrealValidate = True
                 RaiseEvent ehThreadStatus("清除USBKEY成功！！", True)
-                AuthKey.Text = ""
+                If AuthKey.InvokeRequired Then AuthKey.Invoke(New Action(Sub() AuthKey.Text = "")) Else AuthKey.Text = ""
             End If
         End If
        
@@ -102,7 +112,7 @@ Public Class FrmGenKey
         sID = "800crm"
         cID = OrgID
         vID = mCurUserID
-        Dim mSoPinText As String = "rockey"
+        Dim mSoPinText As String = CommonModule.SoPin
         Dim mPIN As Byte()
         Dim mSoPIN As Byte()
         ReDim Key(15)
@@ -153,7 +163,12 @@ Public Class FrmGenKey
             tii.pucSoPin = pSOPIN
             tii.pucUserPin = pUserPIN
             RaiseEvent ehThreadStatus("开始初始化USBKEY设备....", False)
-            Me.AxNDePs1.InitToken(0, tii)
+            Try
+                Me.AxNDePs1.InitToken(0, tii)
+            Finally
+                pSOPIN_gch.Free()
+                pUserPIN_gch.Free()
+            End Try
             RaiseEvent ehThreadStatus("初始化USBKEY设备成功，开始创建密钥文件一...", False)
             fileinfo.lID = 18
             fileinfo.lFileSize = 16
@@ -199,6 +214,7 @@ Public Class FrmGenKey
 
             End If
         Catch ex As Exception
+            mIsrealValidate = False
             Status("初始化USBKEY失败！！", True)
             ' Cleanup has its own Try because the failure may have come before the device was
             ' opened.
@@ -244,6 +260,7 @@ Public Class FrmGenKey
                 mGenKey()
 
             End If
+            mExit = False
 
             Me.Button1.Enabled = True
             Me.Button2.Enabled = True
