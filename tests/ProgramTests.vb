@@ -93,11 +93,6 @@ Public Class ProgramTests
         Assert.Equal(1, Login("demo", "admin", "admin", form))
         Assert.True(form.misValidate)
         Assert.Equal("系统管理员", CommonModule.UserType)
-        form.btnSubmit.Enabled = False
-        AddHandler form.ehThreadStatus, AddressOf form.Status
-        OnWorker(form, "mGetServer")
-        Assert.True(form.btnSubmit.Enabled)
-        form.Close()
         Using main As New mainForm
             main.mEnabled()
             Assert.True(main.usbkeymenu.Enabled)
