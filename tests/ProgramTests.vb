@@ -39,24 +39,6 @@ Public Class ProgramTests
         Return status
     End Function
 
-    ''' <summary>
-    ''' Runs a shown form's worker as its button does, on a thread of its own while this, the
-    ''' window's thread, handles messages; a control used from the worker throws.
-    ''' </summary>
-    Private Shared Sub OnWorker(ByVal form As Windows.Forms.Form, ByVal name As String)
-        form.Show()
-        Windows.Forms.Control.CheckForIllegalCrossThreadCalls = True
-        Try
-            Dim work As Task = Task.Run(Sub() Run(form, name))
-            While Not work.IsCompleted
-                Windows.Forms.Application.DoEvents()
-            End While
-            work.Wait()
-        Finally
-            Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
-        End Try
-    End Sub
-
     Private Shared Function ServerKey(ByVal id As String) As String
         Return CommonModule.ws.query("select usbkey from crm_yh where id=" & id).Tables("result").Rows(0)(0).ToString()
     End Function
@@ -70,10 +52,24 @@ Public Class ProgramTests
         Return key
     End Function
 
+    ''' <summary>
+    ''' 清除USBKey as the shown dialog runs it: its worker on a thread of its own while this, the
+    ''' window's thread, handles messages; a control used from the worker throws.
+    ''' </summary>
     Private Shared Function ClearKey(ByVal userId As String) As FrmGenKey
         Dim key As New FrmGenKey With {.mCurUserID = userId, .mscKey = False}
         AddHandler key.ehThreadStatus, AddressOf key.Status
-        OnWorker(key, "mGetServer")
+        key.Show()
+        Windows.Forms.Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Dim work As Task = Task.Run(Sub() Run(key, "mGetServer"))
+            While Not work.IsCompleted
+                Windows.Forms.Application.DoEvents()
+            End While
+            work.Wait()
+        Finally
+            Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+        End Try
         Return key
     End Function
 

@@ -191,25 +191,25 @@ Public Class mString
     End Function
 
     Public Shared Function mEmail(ByVal mvalue) As String
-        mvalue = mTrim(mvalue)
+        mvalue = HttpUtility.HtmlEncode(mTrim(mvalue))
         If mvalue = "" Then
             Return ""
         Else
-            Return "<a href='mailto:" + HttpUtility.HtmlEncode(mvalue) + "'>" + HttpUtility.HtmlEncode(mvalue) + "</a>"
+            Return "<a href='mailto:" + mvalue + "'>" + mvalue + "</a>"
         End If
 
 
     End Function
 
     Public Shared Function mHref(ByVal mvalue) As String
-        mvalue = mTrim(mvalue)
+        mvalue = HttpUtility.HtmlEncode(mTrim(mvalue))
         If mvalue = "" Then
             Return ""
         ElseIf mvalue.IndexOf(":") > -1 And Not (mvalue.ToLower.StartsWith("http://") Or mvalue.ToLower.StartsWith("https://") Or mvalue.ToLower.StartsWith("ftp://")) Then
             '脚本等其他协议的地址只显示文字
-            Return HttpUtility.HtmlEncode(mvalue)
+            Return mvalue
         Else
-            Return "<a href='" + HttpUtility.HtmlEncode(mvalue) + "' target='_blank'>" + HttpUtility.HtmlEncode(mvalue) + "</a>"
+            Return "<a href='" + mvalue + "' target='_blank'>" + mvalue + "</a>"
         End If
     End Function
     Public Shared Function mCheck(ByVal mvalue) As String

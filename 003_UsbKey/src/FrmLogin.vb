@@ -36,8 +36,6 @@ Public Class FrmLogin
         Dim mErr, mResult, mStr As String
         Dim ms As New mExeSQL
         Dim mNow As String
-        '密码只保存加盐的散列
-        Dim mHash As New System.Security.Cryptography.Rfc2898DeriveBytes(mpass, 16, 10000)
         mNow = Now.ToString()
         ms.mAccessSqlini(AccessData)
         mStr = "select id from mysystable where "
@@ -47,6 +45,8 @@ Public Class FrmLogin
         ms.mSqlExe(mErr, mResult)
         mResult = mString.mTrim(mString.mInt(mResult))
         If mResult = "0" Then
+            '密码只保存加盐的散列
+            Dim mHash As New System.Security.Cryptography.Rfc2898DeriveBytes(mpass, 16, 10000)
             mStr = "insert into mysystable (orgname,username,orgid,userid,lastlogin,mpassword) values ("
             mStr &= "'" & mQuote(orgName) & "'"
             mStr &= ",'" & mQuote(UserName) & "'"
