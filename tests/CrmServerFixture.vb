@@ -2,6 +2,10 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net.Sockets
 
+' Mono's drawing library crashes when several threads draw at once (windows in one test class,
+' pictures in another), so the test classes run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Starts the CRM web service stand-in (stubs/CrmServer, port 80, fresh data) for the tests that
 ''' need it, and stops it after them.

@@ -191,7 +191,7 @@ Public Class mString
     End Function
 
     Public Shared Function mEmail(ByVal mvalue) As String
-        mvalue = HttpUtility.HtmlEncode(mTrim(mvalue))
+        mvalue = System.Net.WebUtility.HtmlEncode(mTrim(mvalue))
         If mvalue = "" Then
             Return ""
         Else
@@ -202,7 +202,7 @@ Public Class mString
     End Function
 
     Public Shared Function mHref(ByVal mvalue) As String
-        mvalue = HttpUtility.HtmlEncode(mTrim(mvalue))
+        mvalue = System.Net.WebUtility.HtmlEncode(mTrim(mvalue))
         If mvalue = "" Then
             Return ""
         ElseIf mvalue.IndexOf(":") > -1 And Not (mvalue.ToLower.StartsWith("http://") Or mvalue.ToLower.StartsWith("https://") Or mvalue.ToLower.StartsWith("ftp://")) Then
