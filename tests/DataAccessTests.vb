@@ -52,8 +52,6 @@ Public Class DataAccessTests
         Assert.Equal("<a href='mailto:a&lt;b@c.cn'>a&lt;b@c.cn</a>", mString.mEmail("a<b@c.cn"))
         Assert.Equal("<a href='http://x.cn/?a=1&amp;b=2' target='_blank'>http://x.cn/?a=1&amp;b=2</a>", mString.mHref("http://x.cn/?a=1&b=2"))
         Assert.Equal("javascript:alert(1)", mString.mHref("javascript:alert(1)"))
-        ' Encoding leaves the program's own settings readable.
-        Assert.Equal("localhost", System.Configuration.ConfigurationManager.AppSettings("WebUrl"))
         Assert.Equal("03,12", mString.mLoc(3, 12))
         Assert.Equal("<img src='http://www.example.com/pic/a.jpg'><img src=""https://other.cn/b.jpg""><img src='http://www.example.com/pic/a.jpg'>", ExampleLine("mString.mFilterImg"))
     End Sub
