@@ -211,6 +211,12 @@ Public Class ProgramTests
         Assert.True(key.mIsrealValidate)
         Assert.Equal("", key.mReturnUsbKey)
         Assert.Equal("", ServerKey("3"))
+        key = New FrmGenKey With {.mCurUserID = "3", .mscKey = False}
+        AddHandler key.ehThreadStatus, AddressOf key.Status
+        key.Show()
+        key.Close()
+        Task.Run(Sub() Run(key, "mGetServer")).Wait()
+        Assert.True(key.mIsrealValidate)
         CommonModule.ws.Url = NoServer
         key = ClearKey("3")
         CommonModule.ws = Nothing

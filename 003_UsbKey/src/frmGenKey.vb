@@ -30,9 +30,10 @@ Public Class FrmGenKey
 
     Public Event ehThreadStatus(ByVal mstat As String, ByVal isexit As Boolean)
     Public Sub Status(ByVal mstat As String, ByVal isexit As Boolean)
-        ' A status raised on the worker thread is shown on the window's thread.
+        ' A status raised on the worker thread is shown on the window's thread, while the dialog
+        ' is still open.
         If Me.InvokeRequired Then
-            Me.Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat, isexit)
+            If Me.IsHandleCreated Then Me.Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat, isexit)
             Exit Sub
         End If
         Me.lbmessage.Text = mstat
@@ -63,7 +64,7 @@ Public Class FrmGenKey
                 mReturnUsbKey = ""
                 mIsrealValidate = True
                 RaiseEvent ehThreadStatus("清除USBKEY成功！！", True)
-                If AuthKey.InvokeRequired Then AuthKey.Invoke(New Action(Sub() AuthKey.Text = "")) Else AuthKey.Text = ""
+                If AuthKey.IsHandleCreated Then AuthKey.Invoke(New Action(Sub() AuthKey.Text = ""))
             End If
         End If
        
