@@ -162,14 +162,14 @@ Public Class SearchBar
     Public Sub ClickHandler(ByVal sender As Object, ByVal e As EventArgs)
         Dim otmp As String = CType(CType(sender, UltraComboEditor).Value, String)
         Dim temp() As String = otmp.Split(":"c)
-        Dim saa As String
-        saa = CType(sender, UltraComboEditor).Name
-        saa = Replace(saa, "fd", "")
+        Dim tmpindex As String
+        tmpindex = CType(sender, UltraComboEditor).Name
+        tmpindex = Replace(tmpindex, "fd", "")
         Dim tmpcg As Con
-        tmpcg = Me(CType(saa, Integer))
+        tmpcg = Me(CType(tmpindex, Integer))
         If temp.Length > 1 Then
-            Dim topeart As String = temp(1).ToLower
-            If topeart = "system.datetime" Then
+            Dim tmptype As String = temp(1).ToLower
+            If tmptype = "system.datetime" Then
                 tmpcg.mva.Visible = False
                 tmpcg.mva1.Visible = True
             Else

@@ -367,23 +367,23 @@ Public Class mGlobals
 End Class
 Public Class ValidateCode
     Public Shared Sub a(ByVal VNum)
-        Dim b = Int(Len(VNum) * 18)
-        Dim f = New System.Drawing.Font("Arial", 10, System.Drawing.FontStyle.Bold)
-        Dim c As System.Drawing.SolidBrush = New SolidBrush(Color.Red)
+        Dim mWidth = Int(Len(VNum) * 18)
+        Dim mFont = New System.Drawing.Font("Arial", 10, System.Drawing.FontStyle.Bold)
+        Dim mBrush As System.Drawing.SolidBrush = New SolidBrush(Color.Red)
         Dim bm As Bitmap
         Dim g As Graphics
-        bm = New Bitmap(b, 20)
+        bm = New Bitmap(mWidth, 20)
         g = Graphics.FromImage(bm)
         '过滤模糊异色文字起点
-        g.DrawString(CType(VNum, String), f, c, New System.Drawing.PointF(2, 4))
+        g.DrawString(CType(VNum, String), mFont, mBrush, New System.Drawing.PointF(2, 4))
         '过滤模糊异色文字终点
         '过滤模糊背景漫反射起点
-        Dim i As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New System.Drawing.Point(0, 0), _
+        Dim mGradient As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New System.Drawing.Point(0, 0), _
                     New System.Drawing.Point(120, 30), _
                     Color.FromArgb(0, 0, 0, 0), _
           Color.FromArgb(255, 255, 255, 255) _
           )
-        g.FillRectangle(i, 0, 0, 120, 30)
+        g.FillRectangle(mGradient, 0, 0, 120, 30)
         Dim ms As New MemoryStream
         bm.Save(ms, ImageFormat.Png)
         HttpContext.Current.Response.ClearContent()
@@ -391,9 +391,9 @@ Public Class ValidateCode
         HttpContext.Current.Response.BinaryWrite(ms.ToArray())
         g.Dispose()
         bm.Dispose()
-        f.Dispose()
-        c.Dispose()
-        i.Dispose()
+        mFont.Dispose()
+        mBrush.Dispose()
+        mGradient.Dispose()
         ms.Close()
         HttpContext.Current.Response.End()
     End Sub

@@ -56,8 +56,8 @@ Public Class mExeSQL
             Dim where As String = ""
             Dim sqlstr As String
             Dim updateCmd As OleDbCommand
-            Dim upeterams As New ArrayList
-            Dim wheeterams As New ArrayList
+            Dim updateParams As New ArrayList
+            Dim whereParams As New ArrayList
             ' 动态创建update语句
             ' Loop through all the columns in the DataTable
             Dim i As Integer
@@ -76,7 +76,7 @@ Public Class mExeSQL
                     param = New Data.OleDb.OleDbParameter(colName, schemaCol.DataType)
                     param.SourceVersion = DataRowVersion.Current
                     param.Value = currentRow(i)
-                    upeterams.Add(param)
+                    updateParams.Add(param)
                 End If
 
                 ' Set stuff for where command
@@ -86,7 +86,7 @@ Public Class mExeSQL
                     param = New Data.OleDb.OleDbParameter(colName, schemaCol.DataType)
                     param.SourceVersion = DataRowVersion.Original
                     param.Value = currentRow(i, DataRowVersion.Original)
-                    wheeterams.Add(param)
+                    whereParams.Add(param)
                 End If
             Next
             ' A row with no changed column is left as the adapter has it (the command builder skips
@@ -100,11 +100,11 @@ Public Class mExeSQL
             ' one.
             updateCmd.Transaction = e.Command.Transaction
             ' 给update赋值
-            For Each param In upeterams
+            For Each param In updateParams
                 updateCmd.Parameters.Add(param)
             Next
             ' 给where赋值
-            For Each param In wheeterams
+            For Each param In whereParams
                 updateCmd.Parameters.Add(param)
             Next
             ' This handler is attached when da is assigned, after the command builder registered

@@ -163,19 +163,18 @@ Module CommonModule
         For j = 0 To lSize - 1
             If Len(T) = 0 Then Exit For
             i = Asc(T)
-            ' EPAS_DES_DECRYPT is 64, one below Asc("A"), so this test accepts "A" to "F". Any
-            ' character that is not hex adds 0 to its nibble.
-            If i > EPAS_DES_DECRYPT And i < Asc("G") Then
+            ' This test accepts "A" to "F". Any character that is not hex adds 0 to its nibble.
+            If i > Asc("@") And i < Asc("G") Then
                 ByteArray(j) = i - Asc("A") + 10
             ElseIf (i > Asc("/") And i < Asc(":")) Then
-                ByteArray(CLng(j)) = i - Asc("0")
+                ByteArray(j) = i - Asc("0")
             End If
             ' The result is at most 15 * 16 = 240, so it always fits in a Byte.
             ByteArray(j) = ByteArray(j) * &H10
             T = Microsoft.VisualBasic.Right(T, T.Length - 1)
             If Len(T) = 0 Then Exit For
             i = Asc(T)
-            If i > EPAS_DES_DECRYPT And i < Asc("G") Then
+            If i > Asc("@") And i < Asc("G") Then
                 ByteArray(j) = i - Asc("A") + 10 + ByteArray(j)
             ElseIf (i > Asc("/") And i < Asc(":")) Then
                 ByteArray(j) = i - Asc("0") + ByteArray(j)

@@ -43,7 +43,7 @@ Public Class Express
 		Dim pos, errpos As Integer
 		Dim result As String
 		Dim word, subword As String
-		Dim leftCollider As Integer
+		Dim leftBrackets As Integer
 		Dim hasand As Boolean
 		If exp.Length = 0 Then
 			Return ""
@@ -59,20 +59,20 @@ Public Class Express
 					If hasand Then
 						Throw New Exception("两个数值相郊!" + exp.Remove(0, pos - word.Length))
 					End If
-					leftCollider = 1
+					leftBrackets = 1
 					subword = exp.Remove(0, pos)
 					errpos = 0
 
-					While errpos < subword.Length And Not leftCollider = 0
+					While errpos < subword.Length And Not leftBrackets = 0
 						If subword.Substring(errpos, 1) = "(" Then
-							leftCollider = leftCollider + 1
+							leftBrackets = leftBrackets + 1
 						End If
 						If subword.Substring(errpos, 1) = ")" Then
-							leftCollider = leftCollider - 1
+							leftBrackets = leftBrackets - 1
 						End If
 						errpos = errpos + 1
 					End While
-					If Not leftCollider = 0 Then
+					If Not leftBrackets = 0 Then
 						Throw New Exception("表达式括号不对称!左括号多。" + exp.Remove(0, pos - word.Length))
 					End If
 					result = result + "(" + dealExpress(subword.Substring(0, errpos - 1)) + " ) "
