@@ -29,7 +29,6 @@ Public Class mImage
         img.Dispose()
         textBmp.Dispose()
         ms.Position = 0
-        createThumnail = ms
         Return ms
     End Function
     '图片以流输出
@@ -57,8 +56,6 @@ Public Class mImage
     End Sub
     Public Sub mInputImage(ByRef mStream As Stream, ByVal mId As String, ByRef errmsg As String)
         Dim img As New Bitmap(mStream)
-        Dim mGlobals1 As New mGlobals
-        Dim mFile1 As New mFile
         mFile.mCreatePath(mGlobals.mGetConfigure("ImagePath"), errmsg)
         mFile.mCreatePath(mGlobals.mGetConfigure("SmallImagePath"), errmsg)
         Dim mPath As String = mGlobals.mGetConfigure("ImagePath") + mId + ".jpg"
@@ -81,7 +78,6 @@ Public Class mImage
         Finally
         End Try
         img.Dispose()
-        mFile1 = Nothing
 
     End Sub
 End Class

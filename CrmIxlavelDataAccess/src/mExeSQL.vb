@@ -29,7 +29,6 @@ Public Class mExeSQL
 
     Private mlog As Boolean
     Public Sub New()
-        Dim mglobal As New mGlobals
         dsn = Crm_Ixlavel.DataAccess.mGlobals.mGetConfigure("ConnectionString")
         If mGlobals.mGetConfigure("mylog") = "1" Then
             mlog = True

@@ -77,10 +77,7 @@ Public Class mFile
 
     Public Shared Function mIsExist(ByVal mpath As String) As Boolean
         Dim finfo As New FileInfo(mpath)
-        Dim mrealvalue As Boolean
-        mrealvalue = finfo.Exists
-        finfo = Nothing
-        Return mrealvalue
+        Return finfo.Exists
     End Function
 
     Public Shared Sub mDelete(ByVal mpath As String, ByRef errmsg As String)

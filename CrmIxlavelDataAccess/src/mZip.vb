@@ -29,8 +29,7 @@ Public Class mZip
     End Sub
     Public Sub mExtract(ByVal mFilePath As String, ByRef mExtract As ArrayList)
         Dim mErrmsg As String
-        Dim sCheck As [String]
-        Dim mCFile As New mFile
+        Dim sCheck As String
         mFile.mCreatePath(mFilePath, mErrmsg)
         Dim entry As C1ZipEntry
         For Each entry In m_Zip.Entries

@@ -16,9 +16,7 @@ Public Class ClsCommand
     Public Shared Function mExeFile(ByVal mFileName As String) As String
         Dim objProcess As Process
         Dim OSI As ProcessStartInfo
-        Dim s As String
         OSI = New ProcessStartInfo()
-        s = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
 
         OSI.FileName = mFileName
         objProcess = Process.Start(OSI)
@@ -55,8 +53,8 @@ Public Class ClsCommand
         Dim mFolder As String
         Dim mStreamOutput As New MyStreamReader
         Dim mStreamError As New MyStreamReader
-        Dim RegProc As New Process
-        Dim PSI As New ProcessStartInfo(System.Environment.GetEnvironmentVariable("ComSpec"))
+        Dim RegProc As Process
+        Dim PSI As ProcessStartInfo
         Dim mSI As System.IO.StreamWriter
         If mFileName <> "" Then
             mFolder = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
@@ -107,8 +105,8 @@ Public Class ClsCommand
         Dim mFolder As String
         Dim mStreamOutput As New MyStreamReader
         Dim mStreamError As New MyStreamReader
-        Dim RegProc As New Process
-        Dim PSI As New ProcessStartInfo(System.Environment.GetEnvironmentVariable("ComSpec"))
+        Dim RegProc As Process
+        Dim PSI As ProcessStartInfo
         Dim mSI As System.IO.StreamWriter
         If mFileName <> "" Then
             mFolder = System.Environment.GetFolderPath(Environment.SpecialFolder.System)

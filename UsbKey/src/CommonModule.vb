@@ -221,9 +221,9 @@ Module CommonModule
             If ws Is Nothing Then
                 ws = New webRefrece.Crm_Service
                 ' The URL uses the first address the host name resolves to, not the name itself.
-                Dim y As System.Net.IPHostEntry = Dns.GetHostByName(mServerName)
-                If Not (y Is Nothing) Then
-                    strip = y.AddressList(0).ToString()
+                Dim host As System.Net.IPHostEntry = Dns.GetHostByName(mServerName)
+                If Not (host Is Nothing) Then
+                    strip = host.AddressList(0).ToString()
                 End If
                 ws.Url = "http://" & strip & "/crm_server/crm_service.asmx"
                 If Cookies Is Nothing Then

@@ -211,7 +211,6 @@ Public Class Express
 	''' <remarks></remarks>
 	Public Function SeleSearch(ByVal Field As String, ByVal seTy As String, ByVal Keyword As String) As String
 
-		Dim rlt As String
 		Dim strWhere As String
 		Select Case seTy
 			'完全匹配
@@ -245,8 +244,7 @@ Public Class Express
 			Case Else
 				strWhere = Field & seTy & "'" & Keyword & "'"
 		End Select
-		rlt = strWhere
-		Return rlt
+		Return strWhere
 	End Function
 
 End Class

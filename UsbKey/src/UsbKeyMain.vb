@@ -17,9 +17,7 @@ Public Class UsbKeyMain
 
     Private Function mGetFilter(ByVal fd As String, ByVal op As String, ByVal value As String) As String
         Dim objExp As New Express
-        Dim sTmp As String = objExp.getExpress(fd, op, value)
-        objExp = Nothing
-        Return sTmp
+        Return objExp.getExpress(fd, op, value)
     End Function
     '得到Sql语句Where后的过滤串，如果正确，字段比检索内容
     Private Function mGetWhereStr() As String

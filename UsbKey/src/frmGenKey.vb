@@ -125,7 +125,7 @@ Public Class FrmGenKey
         ReDim mPIN(vID.Length - 1)
         Try
             '初始化设备
-            Me.AxNDePs1.CreateContext(0, 512)
+            Me.AxNDePs1.CreateContext(0, EPAS_API_VERSION)
             ' HMAC-MD5 of the trimmed code with an empty key. The first two outputs become the
             ' 16-byte keys written to files 18 and 35.
             AxNDHash1.MD5HMAC("", mString.mTrim(AuthKey.Text), ComVB, OutID1, OutID2)
@@ -141,7 +141,7 @@ Public Class FrmGenKey
             ' The user PIN is the user ID's bytes, e.g. ID "42" gives 0x34 0x32.
             mPIN = System.Text.Encoding.GetEncoding(1252).GetBytes(vID)
 
-            Me.AxNDePs1.OpenDevice(1, Car_ID(0))
+            Me.AxNDePs1.OpenDevice(EPAS_OPEN_FIRST, Car_ID(0))
 
             Dim tii As New ePsNDMODLib.WInitTokenInfo
             Dim pSOPIN_gch As System.Runtime.InteropServices.GCHandle
@@ -173,7 +173,7 @@ Public Class FrmGenKey
             RaiseEvent ehThreadStatus("初始化USBKEY设备成功，开始创建密钥文件一...", False)
             fileinfo.lID = 18
             fileinfo.lFileSize = 16
-            fileinfo.ucFileType = 4
+            fileinfo.ucFileType = EPAS_FILETYPE_KEY
             '创建key1文件
             Try
                 ' If creation throws, the file is deleted and created again, so a rerun replaces
@@ -191,7 +191,7 @@ Public Class FrmGenKey
             '创建key2文件
             fileinfo.lID = 35
             fileinfo.lFileSize = 16
-            fileinfo.ucFileType = 4
+            fileinfo.ucFileType = EPAS_FILETYPE_KEY
             Try
                 Me.AxNDePs1.CreateFile(0, fileinfo)
             Catch ex As Exception
