@@ -1,5 +1,5 @@
 Imports System.Diagnostics
-Imports DataAccess
+Imports Crm_Ixlavel.DataAccess
 
 Public Class ClsCommand
     ''' <summary>

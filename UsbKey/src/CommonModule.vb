@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
-Imports DataAccess
+Imports Crm_Ixlavel.DataAccess
 Imports System.Web.Services.Protocols
-Imports ClsWinControl.ClassWin
+Imports Crm_Ixlavel.ClsWinControl
 Imports System
 Imports System.Runtime.Remoting
 Imports System.CodeDom
