@@ -1,7 +1,7 @@
 Imports UsbKey
 
 ''' <summary>
-''' Express, the where-clause builder of the account search, and StringToHex of the key job.
+''' Express, the where-clause builder of the account search, and StringToHex of key generation.
 ''' </summary>
 Public Class ExpressTests
 

@@ -7,7 +7,7 @@ Imports Infragistics.Win.UltraWinEditors
 Imports UsbKey
 
 ''' <summary>
-''' The program's jobs, through its own forms and classes, against the web service stand-in.
+''' The program's tasks, through its own forms and classes, against the web service stand-in.
 ''' </summary>
 <Collection("CrmServer")>
 Public Class ProgramTests

@@ -85,7 +85,6 @@ Public Class mString
 
     Public Shared Function mFilterImg(ByRef shtml As String) As String
         Dim mdomian As String = mGlobals.mGetConfigure("WebURL")
-        Dim mimgpath As String = mGlobals.mGetConfigure("UserImgPath")
 
         Dim msrc As String = mString2.mGetImgSrc(shtml)
         If msrc = "" Then

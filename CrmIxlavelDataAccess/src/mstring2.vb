@@ -4,7 +4,6 @@ Public Class mString2
 
     Public Shared Function mFilterImg(ByRef shtml As String) As String
         Dim mdomian As String = mGlobals.mGetConfigure("WebURL")
-        Dim mimgpath As String = mGlobals.mGetConfigure("UserImgPath")
 
         Dim msrc As String = mGetImgSrc(shtml)
         If msrc = "" Then
@@ -56,12 +55,8 @@ Public Class mString2
         mMatch = mRegex.Match(email)
         If mMatch.Success Then
             email = mMatch.Groups(1).Value
-            mRegex = Nothing
-
             Return True
         End If
-        mRegex = Nothing
-
         Return False
     End Function
     Public Shared Function mReRange(ByVal mValue As String) As String
