@@ -73,7 +73,7 @@ Public Class UsbKeyMain
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         TGrid.DataSource = Nothing
         Dim sSql As String = "select id,crm_yhname,crm_qm ,crm_jiandang,crm_jiaose,usbkey  from crm_yh " & Me.mGetWhereStr
-        ds = WS.query(sSql)
+        ds = ws.query(sSql)
         If Not IsNothing(ds) Then
             If Not IsNothing(ds.Tables("result")) Then
                 If ds.Tables("result").Rows.Count > 0 Then
