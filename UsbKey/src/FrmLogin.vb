@@ -35,8 +35,6 @@ Public Class FrmLogin
     Private Sub mUpdateUser(ByVal mpass As String)
         Dim mErr, mResult, mStr As String
         Dim ms As New mExeSQL
-        Dim mNow As String
-        mNow = Now.ToString()
         ms.mAccessSqlini(AccessData)
         mStr = "select id from mysystable where "
         mStr &= " orgname='" & mQuote(orgName) & "'"

@@ -121,8 +121,6 @@ Public Class FrmGenKey
 
         ReDim Car_ID(sID.Length - 1)
         ReDim Comp_ID(cID.Length - 1)
-        ReDim mSoPIN(mSoPinText.Length - 1)
-        ReDim mPIN(vID.Length - 1)
         Try
             '初始化设备
             Me.AxNDePs1.CreateContext(0, EPAS_API_VERSION)
@@ -135,8 +133,7 @@ Public Class FrmGenKey
             StringToHex(Comp_ID, cID, cID.Length)
 
 
-            ' These GetBytes results replace the arrays sized by ReDim above. Code page 1252 gives
-            ' one byte per character.
+            ' Code page 1252 gives one byte per character.
             mSoPIN = System.Text.Encoding.GetEncoding(1252).GetBytes(mSoPinText)
             ' The user PIN is the user ID's bytes, e.g. ID "42" gives 0x34 0x32.
             mPIN = System.Text.Encoding.GetEncoding(1252).GetBytes(vID)
